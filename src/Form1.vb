@@ -81,7 +81,7 @@ Public Class Form1
     ''' "C:\a\FooBar\x". The comparison ignores case.
     ''' </summary>
     Private Shared Function IsInsideFolder(ByVal folder As String, ByVal path As String) As Boolean
-        Dim baseDir As String = IO.Path.GetFullPath(folder).TrimEnd("\"c, "/"c) & "\"
+        Dim baseDir As String = IO.Path.GetFullPath(folder).TrimEnd("\"c, "/"c) & IO.Path.DirectorySeparatorChar
         Return IO.Path.GetFullPath(path).StartsWith(baseDir, StringComparison.OrdinalIgnoreCase)
     End Function
 
