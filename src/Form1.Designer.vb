@@ -49,6 +49,7 @@ Partial Class Form1
         '
         'btnExportT3D
         '
+        Me.btnExportT3D.Enabled = False
         Me.btnExportT3D.Location = New System.Drawing.Point(90, 12)
         Me.btnExportT3D.Name = "btnExportT3D"
         Me.btnExportT3D.Size = New System.Drawing.Size(75, 60)

@@ -20,6 +20,7 @@ Public Class Form1
 
             pkg = New Package(OpenDlg.FileName)
             file = OpenDlg.FileName
+            btnExportT3D.Enabled = True
             pbProgress.Value = 0
 
             ' These options are enabled only on the first package with version 129 or later, and
@@ -192,51 +193,53 @@ Public Class Form1
         tbMessages.Text = ""
 
         Dim w As New UnStreamWriter(file)
-        Dim actor_list() As Integer = pkg.GetActorList()
+        Try
+            Dim actor_list() As Integer = pkg.GetActorList()
 
-        w.WriteLine("Begin Map")
+            w.WriteLine("Begin Map")
 
-        ' Class names are matched case-insensitively by lowercasing both sides. For example,
-        ' "Brush Light" becomes {"brush", "light"}. Export index i corresponds to reference i+1 in
-        ' actor_list. No progress is reported in this branch until the final 1.
-        If cbUndeleteActors.Checked Then
-            Dim classes() As String = tbUndeleteActorClasses.Text.ToLower.Split(New String() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+            ' Class names are matched case-insensitively by lowercasing both sides. For example,
+            ' "Brush Light" becomes {"brush", "light"}. Export index i corresponds to reference i+1 in
+            ' actor_list. No progress is reported in this branch until the final 1.
+            If cbUndeleteActors.Checked Then
+                Dim classes() As String = tbUndeleteActorClasses.Text.ToLower.Split(New String() {" "c}, StringSplitOptions.RemoveEmptyEntries)
 
-            For i As Integer = 0 To pkg.ExportTable.Count - 1
-                If Array.IndexOf(classes, pkg.ExportTable(i).ClassNameStr.ToLower) <> -1 Then
-                    If Array.IndexOf(actor_list, i + 1) = -1 Then
-                        ExportObject(w, pkg.ExportTable(i))
+                For i As Integer = 0 To pkg.ExportTable.Count - 1
+                    If Array.IndexOf(classes, pkg.ExportTable(i).ClassNameStr.ToLower) <> -1 Then
+                        If Array.IndexOf(actor_list, i + 1) = -1 Then
+                            ExportObject(w, pkg.ExportTable(i))
+                        End If
                     End If
-                End If
-            Next
-        Else
-            For i As Integer = 0 To actor_list.GetUpperBound(0)
-                ' Zero slots in the actor list hold no actor and are skipped.
-                If Not actor_list(i) = 0 Then
-                    ExportObject(w, pkg.ExportTable(actor_list(i) - 1))
+                Next
+            Else
+                For i As Integer = 0 To actor_list.GetUpperBound(0)
+                    ' Zero slots in the actor list hold no actor and are skipped.
+                    If Not actor_list(i) = 0 Then
+                        ExportObject(w, pkg.ExportTable(actor_list(i) - 1))
 
-                    If Not Progress Is Nothing Then
-                        ' Reports i over the last index. For example, with 11 entries, i = 5
-                        ' reports 0.5.
-                        Progress(i / actor_list.GetUpperBound(0))
+                        If Not Progress Is Nothing Then
+                            ' Reports i over the last index. For example, with 11 entries, i = 5
+                            ' reports 0.5; a list of one entry reports 0.
+                            Progress(i / Math.Max(actor_list.GetUpperBound(0), 1))
+                        End If
                     End If
-                End If
-            Next
-        End If
+                Next
+            End If
 
-        ' Packages of version 129 and later get an empty Surface block before End Map.
-        If pkg.PackageVersion >= 129 Then
-            w.WriteLine("Begin Surface")
-            w.WriteLine("End Surface")
-        End If
+            ' Packages of version 129 and later get an empty Surface block before End Map.
+            If pkg.PackageVersion >= 129 Then
+                w.WriteLine("Begin Surface")
+                w.WriteLine("End Surface")
+            End If
 
-        w.WriteLine("End Map")
+            w.WriteLine("End Map")
 
-        If Not Progress Is Nothing Then
-            Progress(1)
-        End If
-
-        w.Close()
+            If Not Progress Is Nothing Then
+                Progress(1)
+            End If
+        Finally
+            w.Close()
+        End Try
     End Sub
 
     ''' <summary>

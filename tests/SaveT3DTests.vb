@@ -6,6 +6,7 @@ Public Class SaveT3DTests
         Dim target As String = IO.Path.GetTempFileName
 
         Using f As New UnrToT3D.Form1
+            Assert.False(f.Controls("btnExportT3D").Enabled) ' until a package is opened
             CType(f.Controls("cbBeautifySomeEnums"), CheckBox).Checked = beautify
             CType(f.Controls("cbUndeleteActors"), CheckBox).Checked = undelete
             f.SaveT3D(New Package(PackageTests.Sample(file)), target, AddressOf f.Progress)
