@@ -355,7 +355,7 @@ Public Class Form1
 
                         Return True
                     Case "Sounds"
-                        Dim e As Integer
+                        Dim bytesLeft As Integer
 
                         result = "("
                         buf = New BinaryBuffer(prop.RawValue, False)
@@ -365,9 +365,9 @@ Public Class Form1
                         ' after the count fit within five bytes per element, they are read as
                         ' compact references; otherwise they are read as property lists. For
                         ' example, count 3 with 12 bytes left (12 <= 15) is read as references.
-                        e = buf.Size - buf.Position
+                        bytesLeft = buf.Size - buf.Position
 
-                        If e <= count * 5 Then
+                        If bytesLeft <= count * 5 Then
                             For i = 0 To count - 1
                                 result &= pkg.GetFullObjectName(buf.R.ReadCompact(), True)
 
