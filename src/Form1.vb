@@ -53,20 +53,20 @@ Public Class Form1
                         Dim sm As New StaticMesh(item)
                         ' Meshes go into a folder named after the chosen T3D file, beside it. For
                         ' example, C:\maps\Foo.t3d puts meshes in C:\maps\Foo\.
-                        Dim fn As String = IO.Path.Combine(IO.Path.GetDirectoryName(SaveDlg.FileName) & "\", IO.Path.GetFileNameWithoutExtension(SaveDlg.FileName))
+                        Dim meshFolder As String = IO.Path.Combine(IO.Path.GetDirectoryName(SaveDlg.FileName) & "\", IO.Path.GetFileNameWithoutExtension(SaveDlg.FileName))
 
-                        IO.Directory.CreateDirectory(fn)
+                        IO.Directory.CreateDirectory(meshFolder)
                         If cbExportStaticMeshesAs.SelectedIndex = 1 Then
-                            Dim target As String = fn & "\" & item.ObjectNameStr & ".ASE"
+                            Dim target As String = meshFolder & "\" & item.ObjectNameStr & ".ASE"
                             ' Object names come from the package. Any name whose full path
                             ' resolves outside the folder, such as one containing "..\", is
                             ' skipped silently.
-                            If IsInsideFolder(fn, target) Then
+                            If IsInsideFolder(meshFolder, target) Then
                                 sm.SaveASE(target)
                             End If
                         ElseIf cbExportStaticMeshesAs.SelectedIndex = 2 Then
-                            Dim target As String = fn & "\" & item.ObjectNameStr & ".T3D"
-                            If IsInsideFolder(fn, target) Then
+                            Dim target As String = meshFolder & "\" & item.ObjectNameStr & ".T3D"
+                            If IsInsideFolder(meshFolder, target) Then
                                 IO.File.WriteAllText(target, sm.ToT3D)
                             End If
                         End If
